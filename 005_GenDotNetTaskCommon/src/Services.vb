@@ -1,6 +1,3 @@
-Imports System.Xml.Linq
-Imports GenDotNet.LinqGeneratorHostView
-
 ' The services a generation task calls, in the order it calls them.
 
 Public Interface ICheckOutService
@@ -12,7 +9,7 @@ Public Interface IShouldOverwriteService
 End Interface
 
 Public Interface ILinqToXmlProcess
-    Function Generate(ByVal inputXml As String, ByVal addInRoot As String, ByVal addInName As String, ByVal templateName As String, ByVal templateDirectory As String, ByRef linqGeneratorBase As LinqGeneratorBase) As String
+    Function Generate(ByVal inputXml As String, ByVal addInRoot As String, ByVal addInName As String, ByVal templateName As String, ByVal templateDirectory As String, ByRef linqGeneratorBase As GenDotNet.LinqGeneratorHostView.LinqGeneratorBase) As String
 End Interface
 
 Public Interface ICodeSmithProcessService

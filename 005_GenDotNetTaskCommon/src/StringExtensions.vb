@@ -1,10 +1,8 @@
-Imports System.Runtime.CompilerServices
-
 Public Module StringExtensions
     ''' <summary>
     ''' The part after the last delimiter, or the whole string where there is none.
     ''' </summary>
-    <Extension()>
+    <System.Runtime.CompilerServices.Extension()>
     Public Function SubstringAfterLast(ByVal value As String, ByVal delimiter As String) As String
         Dim index As Integer = value.LastIndexOf(delimiter, StringComparison.Ordinal)
         If index < 0 Then
