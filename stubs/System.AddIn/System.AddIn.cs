@@ -115,7 +115,7 @@ namespace System.AddIn.Hosting
         /// <summary>Scans the pipeline folder and records each add-in whose chain is whole.</summary>
         public static void Update(string pipelineRootFolderPath)
         {
-            string root = FullPath(pipelineRootFolderPath);
+            string root = Path.GetFullPath(pipelineRootFolderPath);
             if (!Directory.Exists(root))
                 throw new DirectoryNotFoundException(root);
 
@@ -135,22 +135,15 @@ namespace System.AddIn.Hosting
                         foreach (ConstructorInfo addInAdapter in Constructors(addInAdapters, view).Where(c => contract.IsAssignableFrom(c.DeclaringType)))
                             foreach (ConstructorInfo hostAdapter in Constructors(hostAdapters, contract))
                                 tokens.Add(new AddInToken(addIn, addInAdapter, hostAdapter));
-            lock (Store)
-                Store[root] = tokens;
+            Store[root] = tokens;
         }
 
         /// <summary>The recorded add-ins of the folder whose host adapter is the given host view.</summary>
         public static Collection<AddInToken> FindAddIns(Type hostViewOfAddIn, string pipelineRootFolderPath)
         {
             List<AddInToken> tokens;
-            lock (Store)
-                Store.TryGetValue(FullPath(pipelineRootFolderPath), out tokens);
+            Store.TryGetValue(Path.GetFullPath(pipelineRootFolderPath), out tokens);
             return new Collection<AddInToken>((tokens ?? new List<AddInToken>()).Where(t => hostViewOfAddIn.IsAssignableFrom(t.HostAdapter)).ToList());
-        }
-
-        private static string FullPath(string path)
-        {
-            return Path.GetFullPath(path.Replace('\\', Path.DirectorySeparatorChar));
         }
 
         private static IEnumerable<ConstructorInfo> Constructors(IEnumerable<Type> types, Type parameter)
@@ -164,9 +157,8 @@ namespace System.AddIn.Hosting
             string folder = Path.Combine(root, segment);
             if (!Directory.Exists(folder))
                 return new Type[0];
-            lock (Folders)
-                if (!Folders.Contains(folder))
-                    Folders.Add(folder);
+            if (!Folders.Contains(folder))
+                Folders.Add(folder);
             return Directory.GetFiles(folder, "*.dll").SelectMany(f => Assembly.LoadFrom(f).GetTypes()).ToArray();
         }
 
@@ -177,13 +169,12 @@ namespace System.AddIn.Hosting
             Assembly loaded = AppDomain.CurrentDomain.GetAssemblies().FirstOrDefault(a => a.GetName().Name == name);
             if (loaded != null)
                 return loaded;
-            lock (Folders)
-                foreach (string folder in Folders)
-                {
-                    string file = Path.Combine(folder, name + ".dll");
-                    if (File.Exists(file))
-                        return Assembly.LoadFrom(file);
-                }
+            foreach (string folder in Folders)
+            {
+                string file = Path.Combine(folder, name + ".dll");
+                if (File.Exists(file))
+                    return Assembly.LoadFrom(file);
+            }
             return null;
         }
     }
