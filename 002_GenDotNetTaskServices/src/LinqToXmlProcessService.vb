@@ -83,7 +83,7 @@ Public Class LinqToXmlProcessService
             Console.WriteLine(ex)
         End Try
         Dim addIns = AddInStore.FindAddIns(GetType(LinqGeneratorBase), addInPath)
-        Dim addInToken As AddInToken = addIns.Item(0)
+        Dim addInToken As AddInToken = addIns.FirstOrDefault()
         If Not addInToken Is Nothing Then
             Try
                 Return addInToken.Activate(Of LinqGeneratorBase)(AddInSecurityLevel.FullTrust)

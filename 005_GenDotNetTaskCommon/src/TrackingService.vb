@@ -79,10 +79,14 @@ Public Class TrackingService
         SetTrackPoints(profile, thisAssembly)
 
         Dim oPingObject As Object
-        ' Each object is used only to find its assembly. Repeating an assembly, including this
-        ' one, adds its track points again. An item that is Nothing throws here.
+        Dim scanned As New List(Of Assembly) From {thisAssembly}
+        ' Each object is used only to find its assembly, and each assembly, including this one,
+        ' is scanned once. An item that is Nothing throws here.
         For Each oPingObject In Me.mPingObjects
-            SetTrackPoints(profile, oPingObject.GetType().Assembly)
+            If Not scanned.Contains(oPingObject.GetType().Assembly) Then
+                scanned.Add(oPingObject.GetType().Assembly)
+                SetTrackPoints(profile, oPingObject.GetType().Assembly)
+            End If
         Next
 
         Return profile

@@ -29,6 +29,19 @@ Public Class ServicesTests
         Assert.Same(activated, generator)
         Assert.Null(service.Generate("<input/>", assemblyName, "LinqGenerator", "NoSuchTemplate", folder, generator))
         Assert.Null(service.Generate("<input/>", assemblyName, "LinqGenerator", "ServicesTests", folder, generator))
+
+        ' A pipeline folder that holds no add-in hands back no generator, and the template still runs.
+        Dim root As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString())
+        Directory.CreateDirectory(Path.Combine(root, "LinqGeneratorAddIns"))
+        Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(root, "a", "b", "c")).FullName
+        generator = Nothing
+        Try
+            Assert.Equal("nspace.input", service.Generate("<input/>", assemblyName, "LinqGenerator", "nametemplate", folder, generator))
+            Assert.Null(generator)
+        Finally
+            Environment.CurrentDirectory = folder
+            Directory.Delete(root, True)
+        End Try
     End Sub
 
     <Fact>
