@@ -79,12 +79,11 @@ Public Class TrackingService
         SetTrackPoints(profile, thisAssembly)
 
         Dim oPingObject As Object
-        Dim scanned As New List(Of Assembly) From {thisAssembly}
+        Dim scanned As New HashSet(Of Assembly) From {thisAssembly}
         ' Each object is used only to find its assembly, and each assembly, including this one,
         ' is scanned once. An item that is Nothing throws here.
         For Each oPingObject In Me.mPingObjects
-            If Not scanned.Contains(oPingObject.GetType().Assembly) Then
-                scanned.Add(oPingObject.GetType().Assembly)
+            If scanned.Add(oPingObject.GetType().Assembly) Then
                 SetTrackPoints(profile, oPingObject.GetType().Assembly)
             End If
         Next
