@@ -14,7 +14,7 @@ using View = AddInView::Samples.Performance;
 public class PerformanceTests
 {
     /// <summary>The pipeline that the build lays out beside the host.</summary>
-    private static readonly string PipelineRoot = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../009_SamplesPerformanceHost/src/bin"));
+    private static readonly string PipelineRoot = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../src/Samples.Performance.Host/bin"));
 
     private static IAddIn Activate()
     {
