@@ -34,11 +34,6 @@ namespace System.Workflow.Runtime
             _trackingServices = trackingServices;
         }
 
-        public Guid InstanceId
-        {
-            get { return _instanceId; }
-        }
-
         /// <summary>Runs the instance to completion, sending each tracking channel the workflow events its profile asks for.</summary>
         public void Start()
         {
